@@ -14,12 +14,15 @@ Public Class Form1
         EscB = True
     End Sub
 
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub Form1_Shown(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Shown
         Me.Visible = True
 
         ' This lets the now-visible window paint before Initialize runs.
         Application.DoEvents()
         Initialize()
+        ' Initialize returns once the window has closed. That close happened inside MainLoop's
+        ' DoEvents, which Mono's own message loop never sees, so the program ends here.
+        End
     End Sub
     ''' <summary>
     ''' This does not scale the image. It draws the image unscaled, centred horizontally and

@@ -49,7 +49,7 @@ Public Module Main
 #End Region
 
     Public SpriteMgr As cSprManager
-    Public InpMgr As cInputMgr
+    Public InpMgr As New cInputMgr
 
     Public GameMode As E_GameMode
     Public Level As cInLevel
@@ -99,8 +99,8 @@ Public Module Main
         Scene.SetShadowParameters(TVGlob.RGBA(0.0, 0.0, 0.0, 0.3), True)
 
         SpriteMgr = New cSprManager
-        InpMgr = New cInputMgr
         SpellMgr = New cSpellMgr
+        SpellMgr.SelectMySpell(SpellMgr.SelectedSpell)
 
         For i As Integer = 0 To 3
             ' Tribe comes from the index first; shamans 0 and 1 get Blue and Red set explicitly

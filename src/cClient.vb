@@ -46,6 +46,7 @@ Public Class cClient
 
     Public Sub sock_Error(ByVal source As SSClient, ByVal err As SS_ERROR, ByVal msg As String) Handles sock.onError
         sock.disconnect()
+        myManager.connectionClosed(myID)
     End Sub
 
     Private Sub Msgs(ByRef msg As cMessage) Handles msgHandler.messageReceived

@@ -131,7 +131,7 @@ Public Class cLevelManager
     ''' </summary>
     Public Function CheckSpellCollide(ByVal sp As cSpell, ByVal s As cSprManager.S_Sprite) As Integer
 
-        For f As Integer = 0 To Main.NumPlayers
+        For f As Integer = 0 To Main.NumPlayers - 1
             Select Case sp.Direction
 
                 Case cSprManager.E_Direction.Left
