@@ -205,14 +205,16 @@ Public Class RuleTests
     <Fact>
     Public Sub ABlastLeavingTheScreenFreesItsSlotForTheNext()
         World.Start()
-        Shamans(0).Xpos = 30
+        Place(0, "Tovrak", 30, 10)
         Shamans(0).CurrentDirection = cSprManager.E_Direction.Left
         SpellMgr.CreateSpell(cSprManager.E_SpriteType.Spell_Blast, 0)
         Dim blast = SpellSlots()(0)
         Assert.Equal(930.0F, Shamans(0).Mana)
-        Assert.Equal({30, 276}, {blast.XPos, blast.ZPos})
+        Assert.Equal({30, 24}, {blast.XPos, blast.ZPos})
         Assert.Equal(cSprManager.E_Direction.Left, blast.Direction)
         Assert.True(RunUntil(Function() SpellSlots()(0) Is Nothing))
+        ' It passes the corner where shaman 2, not in the game, stands unseen.
+        Assert.False(PumpUntil(Function() Shamans(2).Health <> 0, 0.3))
         SpellMgr.CreateSpell(cSprManager.E_SpriteType.Spell_Blast, 0)
         Assert.Single(SpellSlots())
         Assert.NotNull(SpellSlots()(0))
