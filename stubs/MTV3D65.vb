@@ -1,26 +1,25 @@
 ' Stand-in for the MTV3D65 engine (a Windows 3D engine that can't be had here): only the members
 ' that the game calls. It draws with System.Drawing into the control handed to Init3DWindowed
 ' and reads keys from that control's window.
-Imports System.Collections.Generic
 
 Namespace MTV3D65
 
+    ' The game passes these settings as plain numbers, which the stand-in does not read.
     Public Enum CONST_TV_WATERMARKPLACE
-        TV_WATERMARK_BOTTOMRIGHT = 3
+        NotUsed
     End Enum
 
     Public Enum CONST_TV_TEXTUREFILTER
-        TV_FILTER_BILINEAR = 1
+        NotUsed
     End Enum
 
     Public Enum CONST_TV_SHADEMODE
-        TV_SHADEMODE_GOURAUD = 1
+        NotUsed
     End Enum
 
-    ''' <summary>The ARGB value of the colour that draws transparent; 0 keys nothing.</summary>
+    ''' <summary>The ARGB value of the colour that draws transparent; None keys nothing.</summary>
     Public Enum CONST_TV_COLORKEY
-        TV_COLORKEY_NO = 0
-        TV_COLORKEY_BLACK = -16777216
+        None = 0
     End Enum
 
     Public Enum CONST_TV_KEY
@@ -77,13 +76,13 @@ Namespace MTV3D65
 
     Public Class TVTextureFactory
         ''' <summary>Width and height are the file's own: Draw_Texture stretches to its box.</summary>
-        Public Function LoadTexture(ByVal file As String, ByVal name As String, ByVal width As Integer, ByVal height As Integer, Optional ByVal colorKey As CONST_TV_COLORKEY = CONST_TV_COLORKEY.TV_COLORKEY_NO) As Integer
+        Public Function LoadTexture(ByVal file As String, ByVal name As String, ByVal width As Integer, ByVal height As Integer, Optional ByVal colorKey As CONST_TV_COLORKEY = CONST_TV_COLORKEY.None) As Integer
             Dim bmp As Bitmap = Nothing
             Try
                 Using fs As New IO.FileStream(file, IO.FileMode.Open, IO.FileAccess.Read)
                     bmp = New Bitmap(Image.FromStream(fs))
                 End Using
-                If colorKey <> CONST_TV_COLORKEY.TV_COLORKEY_NO Then bmp.MakeTransparent(Color.FromArgb(colorKey))
+                If colorKey <> CONST_TV_COLORKEY.None Then bmp.MakeTransparent(Color.FromArgb(colorKey))
             Catch ex As Exception When TypeOf ex Is IO.IOException OrElse TypeOf ex Is ArgumentException
             End Try
             Device.Textures.Add(bmp)

@@ -18,11 +18,7 @@ Public Class JobTests
                 End Try
             End While
             Assert.NotNull(peer)
-            Dim move As New cMessage(cMessage.MESSAGES.M_MoveEvent)
-            move.addInt(cSprManager.E_Tribe.Red)
-            move.addBoolean(True)
-            move.addInt(cSprManager.E_Direction.Left)
-            Dim sent = Wire(move)
+            Dim sent = RennelWalksLeft()
             peer.GetStream().Write(sent, 0, sent.Length)
             Dim back(sent.Length - 1) As Byte
             peer.GetStream().ReadTimeout = 10000
@@ -117,11 +113,7 @@ Public Class JobTests
     Public Sub Job06_AnotherPlayerOnThePortMovesOnScreenAndMayLeave()
         World.Start()
         Dim peer As New TcpClient("127.0.0.1", Port)
-        Dim move As New cMessage(cMessage.MESSAGES.M_MoveEvent)
-        move.addInt(cSprManager.E_Tribe.Red)
-        move.addBoolean(True)
-        move.addInt(cSprManager.E_Direction.Left)
-        Dim sent = Wire(move)
+        Dim sent = RennelWalksLeft()
         peer.GetStream().Write(sent, 0, sent.Length)
         Assert.True(RunUntil(Function() Shamans(1).Xpos < 452))
         Assert.Equal(2, ServerClientMgr.getNumConnections())

@@ -131,4 +131,13 @@ Module World
     Public Function Wire(ByVal m As cMessage) As Byte()
         Return Text.Encoding.ASCII.GetBytes(m.buildMessage())
     End Function
+
+    ''' <summary>The move message that a second player sends for the Red tribe.</summary>
+    Public Function RennelWalksLeft() As Byte()
+        Dim move As New cMessage(cMessage.MESSAGES.M_MoveEvent)
+        move.addInt(cSprManager.E_Tribe.Red)
+        move.addBoolean(True)
+        move.addInt(cSprManager.E_Direction.Left)
+        Return Wire(move)
+    End Function
 End Module
