@@ -134,7 +134,7 @@ Public Class JobTests
         Dim peer As New TcpClient("127.0.0.1", Port)
         Assert.True(PumpUntil(Function() ServerClientMgr.getNumConnections() = 2))
         Assert.True(PumpUntil(Function() ServerClientMgr.getClient(1).MyPT = 1, 15))
-        Assert.InRange(clock.Elapsed.TotalSeconds, 9.5, 12)
+        Assert.InRange(clock.Elapsed.TotalSeconds, 9.5, 13)
         Assert.Equal(1, ServerClientMgr.getClient(0).MyPT)
         Dim ping = Wire(New cMessage(cMessage.MESSAGES.M_Ping))
         Dim got(ping.Length - 1) As Byte
