@@ -103,13 +103,12 @@ Module World
                          End Function)
     End Function
 
-    Public Function Frames(ByVal n As Integer) As Integer
+    Public Sub Frames(ByVal n As Integer)
         For i As Integer = 1 To n
             Level.Render()
             Application.DoEvents()
         Next
-        Return n
-    End Function
+    End Sub
 
     Public Function Debugger() As String
         Return Global.ShamanShowdown2.My.MyProject.Forms.frmDebugger.t_NetTraffic.Text
