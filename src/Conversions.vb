@@ -2,7 +2,7 @@ Public Module Conversions
     Public Function convString2Int(ByRef stVal As String) As Integer
         Dim R As Integer
 
-        R = Asc(Mid(stVal, 1, 1)) + Asc(Mid(stVal, 2, 1)) * 256 + Asc(Mid(stVal, 3, 1)) * 65536 + Asc(Mid(stVal, 4, 1)) * 16777216
+        R = Asc(Mid(stVal, 1, 1)) + Asc(Mid(stVal, 2, 1)) * 256 + Asc(Mid(stVal, 3, 1)) * 65536 + (Asc(Mid(stVal, 4, 1)) << 24)
         stVal = Mid(stVal, 5)
 
         Return R
@@ -13,7 +13,7 @@ Public Module Conversions
         Dim Byte2 As Byte
         Dim Byte3 As Byte
         Dim Byte4 As Byte
-        Byte4 = ((Value And &HFF000000) / 16777216)
+        Byte4 = ((Value >> 24) And &HFF)
         Byte3 = ((Value And 16711680) / 65536)
         Byte2 = ((Value And 65280) / 256)
         Byte1 = (Value And &HFF)

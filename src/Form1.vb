@@ -32,8 +32,8 @@ Public Class Form1
     Public Function iResize(ByVal original As Bitmap, ByVal size As Size, ByVal backColor As Color) As Bitmap
         Dim _result As New Bitmap(size.Width, size.Height)
 
-        Using g As Graphics = Graphics.FromImage(_result)
-            g.FillRectangle(New SolidBrush(backColor), New Rectangle(Point.Empty, _result.Size))
+        Using g As Graphics = Graphics.FromImage(_result), b As New SolidBrush(backColor)
+            g.FillRectangle(b, New Rectangle(Point.Empty, _result.Size))
             g.DrawImage(original, New Point(CInt(size.Width / 2 - original.Width / 2), (size.Height - original.Height)))
         End Using
 

@@ -9,8 +9,9 @@ Module ModTools
 
     Public Function SafeImageFromFile(ByVal path As String) As System.Drawing.Image
         ' Opens read-only; a missing path throws FileNotFoundException.
-        Using fs As New IO.FileStream(path, IO.FileMode.Open, IO.FileAccess.Read)
-            Return System.Drawing.Image.FromStream(fs)
+        ' The copy keeps no tie to the stream, which closes on return.
+        Using fs As New IO.FileStream(path, IO.FileMode.Open, IO.FileAccess.Read), img As System.Drawing.Image = System.Drawing.Image.FromStream(fs)
+            Return New System.Drawing.Bitmap(img)
         End Using
     End Function
 

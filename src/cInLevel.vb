@@ -70,8 +70,8 @@ Public Class cInLevel
         If Shamans(0).IsPlaying Then
             Tv2DUI.Draw_Texture(HUD, 1, 1, 271, 71)
             ' The third argument is the right edge, not a width. Health 500 gives an edge at x
-            ' 100.
-            Tv2DUI.Draw_FilledBox(59, 26, Shamans(0).Health * 0.2, 29, TVGlob.RGBA(0.0, 1.0, 0.0, 1.0))
+            ' 134, and health 1000 one at 209, left of the icon.
+            Tv2DUI.Draw_FilledBox(59, 26, Shamans(0).Health * 0.15 + 59, 29, TVGlob.RGBA(0.0, 1.0, 0.0, 1.0))
 
             ' Mana is capped at 1000, so the edge stays between 63 and 213, left of the icon at
             ' 219.
@@ -90,12 +90,14 @@ Public Class cInLevel
         'shaman 2
         If Shamans(1).IsPlaying Then
             Tv2DUI.Draw_Texture(HUD, 1, 73, 271, 144)
-            Tv2DUI.Draw_FilledBox(59, 99, Shamans(1).Health * 0.2, 102, TVGlob.RGBA(0.0, 1.0, 0.0, 1.0))
+            Tv2DUI.Draw_FilledBox(59, 99, Shamans(1).Health * 0.15 + 59, 102, TVGlob.RGBA(0.0, 1.0, 0.0, 1.0))
             Tv2DUI.Draw_FilledBox(59, 124, Shamans(1).Mana * 0.15 + 63, 127, TVGlob.RGBA(0.0, 0.0, 1.0, 1.0))
 
             If MyShaman = 1 Then
                 If SpellMgr.SelectedSpell = cSprManager.E_SpriteType.Spell_Blast Then
                     Tv2DUI.Draw_Texture(HUD_Blast, 218, 94, 255, 131)
+                ElseIf SpellMgr.SelectedSpell = cSprManager.E_SpriteType.Spell_Lightning Then
+                    Tv2DUI.Draw_Texture(HUD_LB, 218, 94, 255, 131)
                 End If
             End If
         End If
@@ -153,10 +155,11 @@ Public Class cInLevel
                                 Shamans(I).SndCooldown = 3
                                 SoundMgr.PlayMeleeAtk()
 
+                                ' Only the attacker's own client reports the damage.
                                 If Shamans(I).ShaAction = cSprManager.E_CurrentShamanAction.A_MeeleeHit Then
-                                    MyClient.Inflict_Damage(SprINT, RNDI(30, 35))
+                                    If I = MyShaman Then MyClient.Inflict_Damage(SprINT, RNDI(30, 35))
                                 ElseIf Shamans(I).ShaAction = cSprManager.E_CurrentShamanAction.A_MeeleeKick Then
-                                    MyClient.Inflict_Damage(SprINT, RNDI(50, 66))
+                                    If I = MyShaman Then MyClient.Inflict_Damage(SprINT, RNDI(50, 66))
                                 End If
                             End If
                         End If
@@ -180,8 +183,8 @@ Public Class cInLevel
 
     End Sub
     ''' <summary>
-    ''' Each rank is the number of other playing shamans with a strictly lower Zpos. Non-playing
-    ''' shamans keep rank 0.
+    ''' Each rank is the number of other playing shamans with a lower rounded Zpos, or the same one
+    ''' and a lower index. Non-playing shamans keep rank 0.
     ''' </summary>
     Public Sub GetRenderOrder()
         Dim I As Integer, X As Integer, Y As Integer, ZPos As Integer
@@ -199,7 +202,7 @@ Public Class cInLevel
                 For X = 0 To 3
                     If Y <> X Then
                         If Shamans(X).IsPlaying Then
-                            If ZPos > Shamans(X).Zpos Then
+                            If ZPos > CInt(Shamans(X).Zpos) OrElse (ZPos = CInt(Shamans(X).Zpos) AndAlso Y > X) Then
                                 Shamans(Y).RenderOrder += 1
                             End If
                         End If

@@ -35,6 +35,7 @@ Public Class cLevelManager
     Public Sub LoadLevel(ByVal ls As String)
         lev = Main.TexFactory.LoadTexture(ls, "land", 1024, 768, CType(-327764, CONST_TV_COLORKEY))
         Dim lsm = Replace(ls, ".png", "msk.png")
+        If Not levmsk Is Nothing Then levmsk.Dispose()
         levmsk = ModTools.SafeImageFromFile(lsm)
         Dim infoL = Replace(ls, ".png", ".inf")
         Sky1 = Main.TexFactory.LoadTexture(Application.StartupPath & "\sky\DSky0-5b.PNG", "Backdrop", 128, 128)

@@ -492,7 +492,7 @@ Public Class cSprManager
                         ' fails.
                         If Px2 >= Main.Shamans(A).Xpos And Px2 <= Main.Shamans(A).Xpos + Main.Shamans(A).CurrentAnimation.Sprite(Main.Shamans(A).CurrentFrame).Width Then
                             'if x between x' and x' + w
-                            If PZ1 >= Main.Shamans(A).Zpos And PZ1 <= Main.Shamans(A).Zpos + Main.Shamans(A).CurrentAnimation.Sprite(Main.Shamans(A).CurrentFrame).Height Then
+                            If PZ2 >= Main.Shamans(A).Zpos And PZ2 <= Main.Shamans(A).Zpos + Main.Shamans(A).CurrentAnimation.Sprite(Main.Shamans(A).CurrentFrame).Height Then
                                 Return A
                             End If
                         End If

@@ -45,6 +45,13 @@ Public Class JobTests
         Frames(60)
         Assert.True(MapMgr.Clouds(0).xPos < cloud)
         Assert.True(Shamans(0).Mana > 500 AndAlso Shamans(1).Mana > 500)
+
+        ' A low health bar still starts at its left edge, x 59.
+        Shamans(0).Health = 200
+        Frames(1)
+        Dim frame = CType(GetType(MTV3D65.TVEngine).Assembly.GetType("MTV3D65.Device").GetField("BackBuffer", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), Bitmap)
+        Assert.Equal(Color.Lime.ToArgb(), frame.GetPixel(70, 27).ToArgb())
+        Assert.NotEqual(Color.Lime.ToArgb(), frame.GetPixel(40, 27).ToArgb())
     End Sub
 
     <Fact>
@@ -89,6 +96,16 @@ Public Class JobTests
         Assert.True(RunUntil(Function() Shamans(1).Health < before))
         Release(Keys.X)
         Assert.InRange(before - Shamans(1).Health, 50, 66)
+
+        ' Rennel's swing lands too, but it is his own client that reports it, not this one.
+        Shamans(1).CurrentDirection = cSprManager.E_Direction.Left
+        Shamans(1).CurrentFrame = 0
+        heard = Sounds(Sub()
+                           MyClient.EVT_Meelee_Event(cSprManager.E_Tribe.Red, cSprManager.E_SpriteType.MeeleeHit, cSprManager.E_Direction.Left)
+                           Assert.True(RunUntil(Function() Shamans(1).ShaAction = cSprManager.E_CurrentShamanAction.A_Stand))
+                       End Sub)
+        Assert.Matches("attack[1-5]\.wav", heard)
+        Assert.False(PumpUntil(Function() Shamans(0).Health < 1000, 0.5))
     End Sub
 
     <Fact>
@@ -201,6 +218,8 @@ Public Class JobTests
         Dim rest = s & "tail"
         Assert.Equal(123456789, convString2Int(rest))
         Assert.Equal("tail", rest)
+        Assert.Equal(Chr(251) & StrDup(3, Chr(255)), convInt2String(-5))
+        Assert.Equal(-5, convString2Int(Chr(251) & StrDup(3, Chr(255))))
 
         Dim small As New Bitmap(40, 30)
         Using g = Graphics.FromImage(small)

@@ -165,6 +165,9 @@ Public Class RuleTests
         Assert.Equal(-1, SpriteMgr.CheckMeeleeHit(Shamans(0)))
         Shamans(0).CurrentDirection = cSprManager.E_Direction.Right
         Assert.Equal(1, SpriteMgr.CheckMeeleeHit(Shamans(0)))
+        ' Facing right, the strike lands at the feet, 45 below the attacker's top.
+        Shamans(1).Zpos = 282
+        Assert.Equal(1, SpriteMgr.CheckMeeleeHit(Shamans(0)))
         Shamans(1).Xpos = 400
         Assert.Equal(-1, SpriteMgr.CheckMeeleeHit(Shamans(0)))
         Shamans(1).Xpos = 270
@@ -242,6 +245,9 @@ Public Class RuleTests
         Shamans(1).Zpos = 200
         Level.GetRenderOrder()
         Assert.Equal({1, 0}, {Shamans(0).RenderOrder, Shamans(1).RenderOrder})
+        Shamans(1).Zpos = 300
+        Level.GetRenderOrder()
+        Assert.Equal({0, 1}, {Shamans(0).RenderOrder, Shamans(1).RenderOrder})
         Assert.Equal(1, Level.GetShaman(cSprManager.E_Tribe.Red))
         Assert.Equal(-1, Level.GetShaman(cSprManager.E_Tribe.Yellow))
     End Sub
