@@ -66,8 +66,8 @@ Public Class cClient
     End Sub
 
     Public Sub MSG_InitData()
-        Dim mgr As New cMessage(cMessage.MESSAGES.M_InitData)
-        SendData(mgr)
+        Dim mmsg As New cMessage(cMessage.MESSAGES.M_InitData)
+        SendData(mmsg)
     End Sub
 
 End Class
