@@ -68,8 +68,6 @@ Public Class cClientManager
     End Sub
 
     Public Function getNumConnections() As Integer
-        Dim i As Integer
-
         Dim n As Integer = 0
 
         ' If there are no connections yet, return 0
@@ -103,9 +101,6 @@ Public Class cClientManager
     Public Sub SEND_Message(ByVal uID As Integer, ByVal roomName As String, ByVal Msg As String)
 
         Dim mmsg As New cMessage(cMessage.MESSAGES.M_ChatMessage)
-
-        Dim cname As String
-        cname = ""
 
         mmsg.addInt(uID)
         mmsg.addString(Msg)

@@ -37,7 +37,6 @@ Public Class cLevelManager
         Dim lsm = Replace(ls, ".png", "msk.png")
         If Not levmsk Is Nothing Then levmsk.Dispose()
         levmsk = ModTools.SafeImageFromFile(lsm)
-        Dim infoL = Replace(ls, ".png", ".inf")
         Sky1 = Main.TexFactory.LoadTexture(Application.StartupPath & "\sky\DSky0-5b.PNG", "Backdrop", 128, 128)
         Cloud1 = Main.TexFactory.LoadTexture(Application.StartupPath & "\sky\cloud1.png", "cloud1", 179, 82, CType(-327764, CONST_TV_COLORKEY))
         For i = 0 To 33
@@ -165,8 +164,7 @@ Public Class cLevelManager
     ''' GetPixel throws ArgumentOutOfRangeException when x or z lies outside the mask.
     ''' </summary>
     Public Function GetMskPixel(ByVal x As Integer, ByVal z As Integer) As Color
-        Dim c As Color = levmsk.GetPixel(x, z)
-        Return c
+        Return levmsk.GetPixel(x, z)
     End Function
 
 End Class
