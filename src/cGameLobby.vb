@@ -1,6 +1,3 @@
-''' <summary>
-''' This class declares no members and has no behaviour.
-''' </summary>
 Public Class cGameLobby
 
 End Class
