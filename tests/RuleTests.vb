@@ -60,6 +60,7 @@ Public Class RuleTests
         peer.GetStream().ReadTimeout = 5000
         Dim buf(4095) As Byte
         While ids.Count < 4
+            Assert.True(PumpUntil(Function() peer.Available > 0))
             reader.addReceivedData(Text.Encoding.ASCII.GetString(buf, 0, peer.GetStream().Read(buf, 0, buf.Length)))
         End While
         Assert.Equal({cMessage.MESSAGES.M_MoveEvent, cMessage.MESSAGES.M_MeeleeEvent, cMessage.MESSAGES.M_SpellCreated, cMessage.MESSAGES.M_InflictDmg}, ids.OrderBy(Function(x) x).ToArray())
