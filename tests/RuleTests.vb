@@ -57,7 +57,6 @@ Public Class RuleTests
         Dim ids As New List(Of cMessage.MESSAGES)
         Dim reader As New cMessageHandler
         AddHandler reader.messageReceived, Sub(ByRef msg As cMessage) ids.Add(msg.ID)
-        peer.GetStream().ReadTimeout = 5000
         Dim buf(4095) As Byte
         While ids.Count < 4
             Assert.True(PumpUntil(Function() peer.Available > 0))
